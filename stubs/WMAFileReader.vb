@@ -53,7 +53,7 @@ Namespace NAudio.WindowsMediaFormat
         End Function
 
         Protected Overrides Sub Dispose(disposing As Boolean)
-            If disposing AndAlso decoded IsNot Nothing Then decoded.Dispose()
+            If disposing Then decoded.Dispose()
             MyBase.Dispose(disposing)
         End Sub
 
