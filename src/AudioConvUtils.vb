@@ -378,8 +378,8 @@ Public Class AudioConvUtils
 			wav = New WaveFileReader(inputFile)
 
 			If wav.WaveFormat.BitsPerSample <> 16 Then
-				' "out.tmp" becomes "out_.tmp" in the same folder, and this is the name the final
-				' cleanup deletes.
+				' "out.tmp" becomes "out_.tmp" in the same folder. The final cleanup deletes whichever
+				' of the two is left as the working file.
 				tmpReSamplingFile = IO.Path.GetFileNameWithoutExtension(inputFile) & "_" & IO.Path.GetExtension(inputFile)
 				tmpReSamplingFile = IO.Path.Combine(IO.Path.GetDirectoryName(inputFile), tmpReSamplingFile)
 				' The reader is closed so that fConvertWavSamplesTo16bits can open the file and
@@ -390,6 +390,8 @@ Public Class AudioConvUtils
 				If fConvertWavSamplesTo16bits(inputFile, tmpReSamplingFile) Then
 					TryDeleteFile(inputFile)
 					inputFile = tmpReSamplingFile
+				Else
+					tmpReSamplingFile = inputFile
 				End If
 				wav = New WaveFileReader(inputFile)
 			End If

@@ -5,7 +5,7 @@ Public Class helpForm
             "1: SELECT INPUT FILE(S)",
             "Press ""Select File(s)"" or drag the files from a folder and drop them on the list.",
             "Accepted inputs: WAV (PCM, 16, 24 or 32 bits), MP3 and WMA, mono or stereo, up to 10 minutes long.",
-            "At most 99 files can be added while the program is open; a file with another extension is refused.",
+            "At most 99 files can be in the list; a file with another extension is refused.",
             "",
             "Each row shows the input file name, its size in KB, its format and the output file name.",
             "The output name is the input name without dots, hyphens, commas or spaces, cut to 8 characters.",

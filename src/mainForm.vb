@@ -49,10 +49,11 @@ Public Class mainForm
         If ofd.ShowDialog = DialogResult.OK Then
             g_inFile = ofd.FileName
             lastUserPath = IO.Path.GetDirectoryName(g_inFile)
+            g_cntFiles = dgMessages.Rows.Count
             For Each g_inFile In ofd.FileNames
                 g_cntFiles += 1
-                ' The count covers every file added since the form opened. When it reaches 100,
-                ' the rest of the selection is skipped.
+                ' The count starts from the rows in the list. When it reaches 100, the rest of the
+                ' selection is skipped.
                 If g_cntFiles > 99 Then
                     Exit For
                 End If
@@ -116,7 +117,9 @@ Public Class mainForm
                 Dim outputGridName As String
                 ' Typed names go through the same cleaning as a file path. Any text after the last
                 ' dot is dropped as an extension.
-                outputGridName = GetOutputName(dgMessages.Rows(e.RowIndex).Cells(e.ColumnIndex).Value.ToString(), e.RowIndex)
+                outputGridName = GetOutputName(Convert.ToString(dgMessages.Rows(e.RowIndex).Cells(e.ColumnIndex).Value), e.RowIndex)
+                ' A name that cleans to nothing falls back to the one the input file gives.
+                If outputGridName = "" Then outputGridName = GetOutputName(dgMessages.Rows(e.RowIndex).Cells(colInFilePath.Index).Value, e.RowIndex)
                 dgMessages.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = outputGridName
             End If
         Catch ex As Exception
@@ -276,7 +279,7 @@ Public Class mainForm
 
                 outputGridName = dgMessages.Rows(j).Cells(colDest.Index).Value.ToString()
 
-                If String.Compare(fileName, outputGridName) = 0 Then
+                If String.Compare(fileName, outputGridName, True) = 0 Then
                     counter = counter + 1
                     fileName = Mid(baseFileName, 1, 6) + counter.ToString("00")
                     finished = True
@@ -304,7 +307,8 @@ Public Class mainForm
             g_thread_res = APP_RESULT.GENERICERROR
         End If
 
-        RaiseEvent evConversionThreadComplete(thread_result)
+        ' The handler works on the form's controls, so it runs on the form's thread.
+        Me.BeginInvoke(Sub() RaiseEvent evConversionThreadComplete(thread_result))
 
     End Sub
 
@@ -414,6 +418,7 @@ Public Class mainForm
         Dim ext As String = String.Empty
         Dim readOk As Boolean = False
 
+        g_cntFiles = dgMessages.Rows.Count
         For Each g_inFile In files
 
             ext = IO.Path.GetExtension(g_inFile)

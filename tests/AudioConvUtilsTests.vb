@@ -81,6 +81,12 @@ Public Class AudioConvUtilsTests
         AssertConverts(Wav(New WaveFormat(44100, 24, 2), 1), AUDIO_SAMPLE_RATES._24KHz)
     End Sub
 
+    ' The 16-bit step can't write a rate above 65535 Hz, so the working file is converted as it is.
+    <Fact>
+    Public Sub Converts24BitWavAt96KHzLeavingNoWorkingFile()
+        AssertConverts(Wav(New WaveFormat(96000, 24, 1), 1), AUDIO_SAMPLE_RATES._48KHz)
+    End Sub
+
     <Fact>
     Public Sub ConvertsMp3At48KHz()
         AssertConverts(Encoded("in.mp3"), AUDIO_SAMPLE_RATES._48KHz)

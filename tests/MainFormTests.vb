@@ -27,7 +27,7 @@ Public Class MainFormTests
 
     Private Sub DropFiles(ParamArray names() As String)
         Dim paths = names.Select(Function(n) Path.Combine(dir, n)).ToArray()
-        For Each p In paths
+        For Each p In paths.Where(Function(f) Not File.Exists(f))
             File.WriteAllBytes(p, New Byte(3071) {})
         Next
         Dim data As New DataObject(DataFormats.FileDrop, paths)
@@ -81,12 +81,47 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
-    Public Sub ClearListEmptiesGrid()
-        DropFiles("a.wav", "b.wav")
+    Public Sub ClearListEmptiesGridAndFreesItsPlaces()
+        DropFiles(Enumerable.Range(1, 99).Select(Function(i) i & ".wav").ToArray())
 
         Raise(form.btnClearList, "OnClick", EventArgs.Empty)
 
         Assert.Equal(0, form.dgMessages.Rows.Count)
+        DropFiles("a.wav")
+        Assert.Equal(New String() {"a"}, OutputNames())
+    End Sub
+
+    ' The closing message must be shown by the form's own thread, where its timer can close it.
+    <Fact>
+    Public Sub ConvertWritesEachRowAndReportsOnTheFormsThread()
+        Using writer As New NAudio.Wave.WaveFileWriter(Path.Combine(dir, "a.wav"), New NAudio.Wave.WaveFormat(44100, 16, 2))
+            writer.Write(New Byte(176399) {}, 0, 176400)
+        End Using
+        DropFiles("a.wav", "b.mp3")
+        form.txtBrowse.Text = Path.Combine(dir, "out")
+        Dim caption As String = Nothing
+        Dim onFormsThread As Boolean = False
+        Dim closer As New Timer() With {.Interval = 100}
+        AddHandler closer.Tick, Sub()
+                                    Dim box = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot form AndAlso f.Text.StartsWith("MELDAREL"))
+                                    If box Is Nothing Then Return
+                                    closer.Stop()
+                                    onFormsThread = Not box.InvokeRequired
+                                    caption = box.Text
+                                    box.Invoke(New Action(AddressOf box.Close))
+                                End Sub
+        closer.Start()
+
+        Raise(form.btnStartConversion, "OnClick", EventArgs.Empty)
+        Dim deadline = Date.Now.AddSeconds(30)
+        While caption Is Nothing And Date.Now < deadline
+            Application.DoEvents()
+        End While
+
+        closer.Dispose()
+        Assert.True(onFormsThread)
+        Assert.Equal("MELDAREL Audio Converter Error", caption)
+        Assert.True(File.Exists(Path.Combine(dir, "out", "a.wav")))
     End Sub
 
     <Fact>
