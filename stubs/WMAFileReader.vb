@@ -8,11 +8,13 @@ Imports NAudio.Wave
 Namespace NAudio.WindowsMediaFormat
 
     Public Class WMAFileReader
-        Inherits WaveStream
-
-        Private ReadOnly decoded As WaveFileReader
+        Inherits WaveFileReader
 
         Public Sub New(wmaFile As String)
+            MyBase.New(Decode(wmaFile))
+        End Sub
+
+        Private Shared Function Decode(wmaFile As String) As Stream
             Dim tmpWav As String = Path.GetTempFileName()
             Try
                 Dim info As New ProcessStartInfo("ffmpeg", "-nostdin -v error -y -i """ & wmaFile & """ -acodec pcm_s16le -f wav """ & tmpWav & """")
@@ -21,41 +23,11 @@ Namespace NAudio.WindowsMediaFormat
                     ffmpeg.WaitForExit()
                     If ffmpeg.ExitCode <> 0 Then Throw New InvalidDataException("ffmpeg can't decode " & wmaFile)
                 End Using
-                decoded = New WaveFileReader(New MemoryStream(File.ReadAllBytes(tmpWav)))
+                Return New MemoryStream(File.ReadAllBytes(tmpWav))
             Finally
                 File.Delete(tmpWav)
             End Try
-        End Sub
-
-        Public Overrides ReadOnly Property WaveFormat As WaveFormat
-            Get
-                Return decoded.WaveFormat
-            End Get
-        End Property
-
-        Public Overrides ReadOnly Property Length As Long
-            Get
-                Return decoded.Length
-            End Get
-        End Property
-
-        Public Overrides Property Position As Long
-            Get
-                Return decoded.Position
-            End Get
-            Set(value As Long)
-                decoded.Position = value
-            End Set
-        End Property
-
-        Public Overrides Function Read(buffer() As Byte, offset As Integer, count As Integer) As Integer
-            Return decoded.Read(buffer, offset, count)
         End Function
-
-        Protected Overrides Sub Dispose(disposing As Boolean)
-            If disposing Then decoded.Dispose()
-            MyBase.Dispose(disposing)
-        End Sub
 
     End Class
 
