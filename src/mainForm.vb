@@ -54,7 +54,7 @@ Public Class mainForm
                 g_cntFiles += 1
                 ' The count starts from the rows in the list. When it reaches 100, the rest of the
                 ' selection is skipped.
-                If g_cntFiles > 99 Then
+                If g_cntFiles > MAX_FILES_TO_CONVERT Then
                     Exit For
                 End If
                 ' The Double result is rounded into an Integer. A 1536-byte file gives 1.5 and is
@@ -433,7 +433,7 @@ Public Class mainForm
 
             If readOk Then
                 g_cntFiles += 1
-                If g_cntFiles > 99 Then
+                If g_cntFiles > MAX_FILES_TO_CONVERT Then
                     Exit For
                 End If
                 g_flengthkb = FileLen(g_inFile) / 1024
