@@ -159,9 +159,7 @@ Public Class AudioConvUtils
 	Private Shared Function fConvertWavSamplesTo16bits(inputFile As String, outputFile As String) As Boolean
 
 		If inputFile Is Nothing Then Return False
-		If inputFile Is Nothing Then Return False
 
-		If outputFile.Length < 4 Then Return False
 		If outputFile.Length < 4 Then Return False
 		' Input and output must differ, ignoring case, because the output path is deleted and
 		' rewritten while the input is open.
