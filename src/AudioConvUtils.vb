@@ -503,7 +503,7 @@ Public Class AudioConvUtils
 
 		Dim pcmsize As ULong
 		Dim dataitemsize As ULong
-		Dim bHasMetadata As Boolean = False
+		Dim bHasDataChunk As Boolean = False
 
 		Try
 			If Path.GetExtension(filePath).ToLower <> ".wav" Then
@@ -519,10 +519,10 @@ Public Class AudioConvUtils
 			pcmsize = wavefile.SampleCount * wavefile.BlockAlign
 
 			dataitemsize = 44
-			bHasMetadata = False
+			bHasDataChunk = False
 			For i As Integer = 36 To 50
 				If fileBytes(i) = 100 And fileBytes(i + 1) = 97 And fileBytes(i + 2) = 116 And fileBytes(i + 3) = 97 Then ' check "data" ASCII string
-					bHasMetadata = True
+					bHasDataChunk = True
 					' Example: "data" at byte 36 puts the samples at byte 44, the plain 44-byte
 					' header.
 					dataitemsize = i + 8 '4 Bytes for Tag (e.g "data") + 4 Bytes for subchunk size (e.g 10)
@@ -536,7 +536,7 @@ Public Class AudioConvUtils
 			End If
 			wavefile = Nothing
 
-			If bHasMetadata Then
+			If bHasDataChunk Then
 
 				'Resizing fileBytes to PCM data size
 				ReDim Preserve fileBytes(dataitemsize + pcmsize - 1)
@@ -555,7 +555,7 @@ Public Class AudioConvUtils
 			Return False
 		End Try
 
-		Return bHasMetadata
+		Return bHasDataChunk
 
 	End Function
 
@@ -707,7 +707,7 @@ Public Class AudioConvUtils
 		Dim offset As UInt64
 		Dim buffer(511) As Byte
 		Dim fs As FileStream = Nothing
-		Dim bHasMetadata As Boolean = False
+		Dim bHasDataChunk As Boolean = False
 
 		Try
 			If Path.GetExtension(filePath).ToLower <> ".wav" Then
@@ -745,14 +745,14 @@ Public Class AudioConvUtils
 			For i As Integer = 36 To buffer.Length - 10
 				If buffer(i) = 100 And buffer(i + 1) = 97 And buffer(i + 2) = 116 And buffer(i + 3) = 97 Then ' check "data" ASCII string 
 
-					bHasMetadata = True
+					bHasDataChunk = True
 					DataChunkOffset = i + 8 '4 Bytes for Tag (e.g "data") + 4 Bytes for subchunk size (e.g 10)
 					Exit For
 
 				End If
 			Next
 
-			If Not bHasMetadata Then
+			If Not bHasDataChunk Then
 				csum = 0
 			ElseIf samplesLen + DataChunkOffset > fs.Length Then
 				csum = 0
