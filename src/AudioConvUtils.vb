@@ -44,7 +44,7 @@ Public Class AudioConvUtils
 		Dim format As String = IO.Path.GetExtension(filePath).ToLower
 		Dim bIsValid As Boolean = False
 		Dim bHasCorrectSize As Boolean = False
-		Dim bMediaFoundationError As Boolean = False
+		Dim bCodecError As Boolean = False
 		' A length of exactly 10:00 is still accepted.
 		Dim maxTime As New TimeSpan(0, 10, 0)
 
@@ -73,7 +73,7 @@ Public Class AudioConvUtils
 				End If
 			Catch ex As MmException
 				' MmException is caught only for MP3 and maps to ERROR_INVALID_AUDIO_CODEC.
-				bMediaFoundationError = True
+				bCodecError = True
 			Catch ex As Exception
 				bIsValid = False
 				bHasCorrectSize = False
@@ -141,7 +141,7 @@ Public Class AudioConvUtils
 
 		End If
 
-		If bMediaFoundationError Then
+		If bCodecError Then
 			Return APP_RESULT.ERROR_INVALID_AUDIO_CODEC
 		End If
 		If Not bIsValid Then
