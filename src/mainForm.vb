@@ -23,7 +23,7 @@ Public Class mainForm
     Dim g_flengthkb As Integer
     Dim g_outputGridName As String = String.Empty
     Dim g_progBar As Integer = 0
-    Dim g_tamBytes As Integer = 0
+    Dim g_tamKB As Integer = 0
     Dim g_CurrConvRow As Integer = 0
     Dim g_TotalConvRow As Integer = 0
     Dim g_cancelRequest As Boolean = False
@@ -178,25 +178,25 @@ Public Class mainForm
         g_processFinished = False
 
         g_TotalConvRow = 0
-        g_tamBytes = 0
+        g_tamKB = 0
         g_progBar = 0
 
-        ' The grid is disabled by the timer during a run, so this count and the byte total stay
+        ' The grid is disabled by the timer during a run, so this count and the KB total stay
         ' valid until the run ends.
         g_TotalConvRow = dgMessages.Rows.Count
 
         g_errorList.Clear()
 
-        'Calculate total of bytes to be converted
+        'Calculate total of kilobytes to be converted
         For Each row As DataGridViewRow In dgMessages.Rows
             ' colSize holds kilobytes, so the progress bar works in KB. With files of 1500 KB and
             ' 500 KB, the maximum is 2000 and the bar shows 1500 after the first file.
-            g_tamBytes += row.Cells.Item(colSize.Index).Value
+            g_tamKB += row.Cells.Item(colSize.Index).Value
         Next
 
         ' Configure progress bar:
         progBar.Minimum = 0
-        progBar.Maximum = g_tamBytes
+        progBar.Maximum = g_tamKB
         progBar.Value = 0
         progBar.Visible = True
         labelProgress.Visible = True
