@@ -560,7 +560,7 @@ Public Class AudioConvUtils
 	End Function
 
 
-	Private Shared Function fWavWriteOurMetadata(filepath As String, name As String, desc As String, csum As UInt32, samplesCount As UInt32) As Boolean
+	Private Shared Function fWavWriteOurMetadata(filepath As String, name As String, desc As String, csum As UInt32, samplesSize As UInt32) As Boolean
 
 		Try
 			If Path.GetExtension(filepath).ToLower <> ".wav" Then
@@ -586,7 +586,7 @@ Public Class AudioConvUtils
 
 			'Adding Metadata
 			fWavMetadataAddTag(metaData, "ICOP", csum.ToString("X8"))
-			fWavMetadataAddTag(metaData, "ITCH", samplesCount.ToString("X8"))
+			fWavMetadataAddTag(metaData, "ITCH", samplesSize.ToString("X8"))
 			fWavMetadataAddTag(metaData, "ICMT", desc)
 			fWavMetadataAddTag(metaData, "INAM", name)
 
